@@ -23,7 +23,7 @@ Public Class BackgroundConvertor
             Dim index As Integer = (TryCast(ItemsControl.ItemsControlFromItemContainer(V), System.Windows.Controls.ListView)).ItemContainerGenerator.IndexFromContainer(V)
 
 
-            If TypeOf (V.DataContext) Is Data.DataRowView Then
+            If TypeOf (V.DataContext) Is System.Data.DataRowView Then
 
                 Dim rv As System.Data.DataRowView = V.DataContext
                 If rv("PENSDT").ToString.Trim <> String.Empty Then
@@ -92,8 +92,8 @@ Public Class BereichBackgroundConvertor
             Dim index As Integer = (TryCast(ItemsControl.ItemsControlFromItemContainer(V), System.Windows.Controls.ListView)).ItemContainerGenerator.IndexFromContainer(V)
 
 
-            If TypeOf (V.DataContext) Is Data.DataRowView Then
-                Dim rv As Data.DataRowView = V.DataContext
+            If TypeOf (V.DataContext) Is System.Data.DataRowView Then
+                Dim rv As System.Data.DataRowView = V.DataContext
 
                 Dim bSrc As Boolean? = CType(IIf(IsDBNull(rv("SRC")), Nothing, rv("SRC")), Boolean?)
                 Dim bDest As Boolean? = CType(IIf(IsDBNull(rv("DEST")), Nothing, rv("DEST")), Boolean?)
@@ -132,8 +132,8 @@ Public Class ToolTipConverter
             Dim index As Integer = (TryCast(ItemsControl.ItemsControlFromItemContainer(V), System.Windows.Controls.ListView)).ItemContainerGenerator.IndexFromContainer(V)
 
 
-            If TypeOf (V.DataContext) Is Data.DataRowView Then
-                Dim D As Data.DataRowView = V.DataContext
+            If TypeOf (V.DataContext) Is System.Data.DataRowView Then
+                Dim D As System.Data.DataRowView = V.DataContext
                 Dim sToolTip As String = ""
 
                 If D("IPA_ORGBEZ").ToString.Trim <> D("ORGBEZ").ToString.Trim Then

@@ -9,7 +9,7 @@ Imports System.IO
 Imports WeifenLuo.WinFormsUI.Docking
 
 <PlugInInfoAttribute("SYBERAManagement", True, "", False, "", True)> _
-<SecurityInfo(New String() {ProvidedName})> _
+<SecurityInfo(New String() {SYBERAMain.ProvidedName})> _
 Public Class SYBERAMain
     Inherits AbstractPlugInUC
 

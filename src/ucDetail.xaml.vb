@@ -1,14 +1,14 @@
 Imports System.Windows.Threading
 Imports System.ComponentModel
-Imports TORTERIO.BLL.Persons
+Imports ISH.BLL.Persons
 Imports Secure.Interface
 Imports System.Windows.Media.Imaging
 Imports System.IO
-Imports TORTERIO.BLL.LROOE
-Imports TORTERIO.BLL.Documents
-Imports TORTERIO.BLL
-Imports TORTERIO.BLL.Dstnrk
-Imports TORTERIO.Escalation
+Imports ISH.BLL.LROOE
+Imports ISH.BLL.Documents
+Imports ISH.BLL
+Imports ISH.BLL.Dstnrk
+Imports ISH.Escalation
 Imports WeifenLuo.WinFormsUI.Docking
 Public Class ucDetail
 
@@ -31,7 +31,7 @@ Public Class ucDetail
     End Property
 
     Private m_Row As DataRowView
-    Private m_ds As TORTERIO.XMLStructure.TORTERIODataSource
+    Private m_ds As ISH.XMLStructure.ISHDataSource
 
     Private m_SelectedPNR As String
     Private m_SelectedDVERNR As String
@@ -41,9 +41,9 @@ Public Class ucDetail
 
     Private m_bg As New System.ComponentModel.BackgroundWorker
     Private m_Timer As New System.Windows.Forms.Timer
-    Private m_PlugInManager As TORTERIO.PlugInLib.PlugInManager
+    Private m_PlugInManager As ISH.PlugInLib.PlugInManager
 
-    Public Sub New(ByVal pluginManager As TORTERIO.PlugInLib.PlugInManager)
+    Public Sub New(ByVal pluginManager As ISH.PlugInLib.PlugInManager)
         ' Dieser Aufruf ist erforderlich.
         Me.InitializeComponent()
 
@@ -59,7 +59,7 @@ Public Class ucDetail
         AddHandler m_Timer.Tick, AddressOf Me.LoadElementTick
     End Sub
 
-    Public Sub LoadElement(ByVal drv As DataRowView, ByVal ds As TORTERIO.XMLStructure.TORTERIODataSource)
+    Public Sub LoadElement(ByVal drv As DataRowView, ByVal ds As ISH.XMLStructure.ISHDataSource)
         Try
             m_Row = drv
             m_ds = ds
@@ -221,7 +221,7 @@ Public Class ucDetail
             Dim dtKostenstelle = m_ds.RunQuery(SQL)
             cbKostenstelle.ItemsSource = dtKostenstelle.DefaultView
         Catch ex As Exception
-            TORTERIO.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Laden der Kostenstelle " & vbNewLine & ex.Message, ex)
+            ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Laden der Kostenstelle " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
@@ -234,7 +234,7 @@ Public Class ucDetail
             Dim dtKostenstelle = m_ds.RunQuery(SQL, New Common.DbParameter() {m_ds.GetNewParameter("refpersid", m_Row("id"))})
             dgKostenstellen.ItemsSource = dtKostenstelle.DefaultView
         Catch ex As Exception
-            TORTERIO.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Laden der Kostenstelle " & vbNewLine & ex.Message, ex)
+            ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Laden der Kostenstelle " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
@@ -258,7 +258,7 @@ Public Class ucDetail
                 LoadKostenstelle()
             End If
         Catch ex As Exception
-            TORTERIO.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Speichern der Daten " & vbNewLine & ex.Message, ex)
+            ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Speichern der Daten " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
@@ -276,7 +276,7 @@ Public Class ucDetail
                 LoadKostenstelle()
             End If
         Catch ex As Exception
-            TORTERIO.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Speichern der Daten " & vbNewLine & ex.Message, ex)
+            ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Speichern der Daten " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
@@ -305,12 +305,12 @@ Public Class ucDetail
 
     Private Sub DocumentOpenAsync(ByVal sender As Object, ByVal e As DoWorkEventArgs)
         Try
-            Dim tempImgPath As String = Path.Combine(TORTERIO.Utilites.Info.MyDocuments, "RKV-View\Temp")
+            Dim tempImgPath As String = Path.Combine(ISH.Utilites.Info.MyDocuments, "RKV-View\Temp")
             If Not Directory.Exists(tempImgPath) Then
                 Directory.CreateDirectory(tempImgPath)
             End If
 
-            Dim srcImgPath As String = TORTERIO.PropertyService.Get(Of String)("RKVView.SYBERA.SignatureFolder", "D:\DOC\IMG")
+            Dim srcImgPath As String = ISH.PropertyService.Get(Of String)("RKVView.SYBERA.SignatureFolder", "D:\DOC\IMG")
 
             Dim dsv As String = DocServerLib.DocServer.SettingDocServerVerifyPath
             Dim dsj As String = DocServerLib.DocServer.SettingDocServerPath
@@ -393,7 +393,7 @@ Public Class ucDetail
 
                         Else
                             Dim srcImgFilename As String = Path.Combine(dsj, dj.JobWorkingFileName)
-                            Dim tempImgPath As String = Path.Combine(TORTERIO.Utilites.Info.MyDocuments, "RKV-View\Temp")
+                            Dim tempImgPath As String = Path.Combine(ISH.Utilites.Info.MyDocuments, "RKV-View\Temp")
                             Dim tempImgFullFilename As String = Path.Combine(tempImgPath, m_Row("IPA_PNR") & ".jpg")
                             imgUnterschrift.Source = Nothing
 
@@ -542,10 +542,10 @@ Public Class ucDetail
     Private Sub cmdLoadNewUnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdLoadNewUnter.Click
         Try
             Dim d As New FDoc(m_ds, m_PlugInManager, 2070, 1, m_Row("IPA_PNR"), True)
-            d.DocServerPath = TORTERIO.PropertyService.Get(Of String)("RKVView.Documents.DocServerPath", "L:\RKVView_Dokumente")
-            d.DocServerVerifyPath = TORTERIO.PropertyService.Get(Of String)("RKVView.Documents.DocServerVerifyPath", "L:\RKVView_Dokumente\Verify")
-            d.DocServerTimeOut = TORTERIO.PropertyService.Get(Of Integer)("RKVView.Documents.Timeout", 120)
-            d.DocServerUse = TORTERIO.PropertyService.Get(Of Boolean)("RKVView.Documents.UseDocServer", True)
+            d.DocServerPath = ISH.PropertyService.Get(Of String)("RKVView.Documents.DocServerPath", "L:\RKVView_Dokumente")
+            d.DocServerVerifyPath = ISH.PropertyService.Get(Of String)("RKVView.Documents.DocServerVerifyPath", "L:\RKVView_Dokumente\Verify")
+            d.DocServerTimeOut = ISH.PropertyService.Get(Of Integer)("RKVView.Documents.Timeout", 120)
+            d.DocServerUse = ISH.PropertyService.Get(Of Boolean)("RKVView.Documents.UseDocServer", True)
             d.ShowAddLink = True
 
             d.ShowEntfernenColumn = True
