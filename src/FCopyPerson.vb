@@ -1,6 +1,5 @@
 Imports ISH.XMLStructure
 Imports ISH.LogHandler
-Imports System.Data.Common
 
 
 ''' <summary>
