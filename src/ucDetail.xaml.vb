@@ -457,7 +457,7 @@ Public Class ucDetail
 
         Dim ps As New PersonSelector(m_Row("IPA_PNR") & ";", 1, m_ds, PersonSelector.FormContent.PersData, PersonSelector.FormInitialState.none, PersonSelector.ExternalActions.btnOK, Nothing)
 
-        If ps.ShowSelector(Nothing) Then
+        If ps.ShowSelector(Nothing) = Windows.Forms.DialogResult.OK Then
             If ps.PNRs.Length > 0 Then
                 m_SelectedPNR = ps.PNRs.Substring(0, ps.PNRs.Length - 1)
                 m_SelectedDVERNR = 1
