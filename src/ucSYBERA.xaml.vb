@@ -413,7 +413,7 @@ Public Class ucSYBERA
                 Dim dtbereichid As DataTable = m_ds.RunQuery(SQL)
                 Dim i As Integer = 0
                 For Each row As DataRow In dtbereichid.Rows
-                    i = CInt(row("ID"))
+                    If Not IsDBNull(row("ID")) Then i = CInt(row("ID"))
                 Next
                 i = i + 1
                 SQL = "select ID,pers.PNR,dvernr,orgbez from T_FMS_Person pers" & vbCrLf
