@@ -133,8 +133,8 @@ Public Class ucSYBERA
                     newRow.ItemArray = CType(item.rows(0), DataRow).ItemArray
                     ' A person without areas or offices gets DBNull from the left join, which
                     ' formats as empty. TrimEnd removes the leftover commas, e.g. "A," → "A".
-                    newRow("bereich") = item.bereiche.TrimEnd(","c)
-                    newRow("zudst") = item.dienst.TrimEnd(","c)
+                    newRow("bereich") = String.Join(",", item.bereiche.Split(","c).Distinct()).TrimEnd(","c)
+                    newRow("zudst") = String.Join(",", item.dienst.Split(","c).Distinct()).TrimEnd(","c)
                     newDT.Rows.Add(newRow)
                 Next
                 ' erlaubt suche über alle felder
