@@ -132,7 +132,7 @@ Public Class FBereiche
 
     Private Sub cmdAddBereich_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         Try
-            If (txtNewName.Text <> String.Empty) Then
+            If (txtNewName.Text <> String.Empty AndAlso txtNewName.Text <> "Bitte Namen eingeben...") Then
                 Dim NewId As Integer = GetLastId("ID", "T_SYBERA_BEREICHE", m_ds)
                 Dim sql As String = "INSERT INTO T_SYBERA_BEREICHE (ID,NAME) VALUES (" & NewId & ",@name)"
                 m_ds.ExcecuteNonQuery(sql, m_ds.GetNewParameter("name", txtNewName.Text))
@@ -152,7 +152,8 @@ Public Class FBereiche
     End Sub
 
     Private Sub txtNewName_GotFocus(sender As System.Object, e As System.Windows.RoutedEventArgs)
-        ' This string must match the XAML Text and the text restored in LostFocus.
+        ' This string must match the XAML Text, the text restored in LostFocus and the check in
+        ' cmdAddBereich_Click.
         If (txtNewName.Text = "Bitte Namen eingeben...") Then
             txtNewName.Text = ""
         End If
