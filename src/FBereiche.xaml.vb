@@ -96,6 +96,8 @@ Public Class FBereiche
             If (m_BerTable IsNot Nothing) Then
                 Dim Changes As DataTable = m_BerTable.GetChanges()
                 If Changes IsNot Nothing Then
+                    ' All ticks are written in one transaction, which the Catch rolls back.
+                    m_ds.BeginTransaction()
                     For Each Row As DataRow In Changes.Rows
                         ' Only a change of Checked is written. Rows modified only through DEST or
                         ' SRC pass through unchanged.
@@ -111,6 +113,7 @@ Public Class FBereiche
                             m_ds.ExcecuteNonQuery("INSERT INTO T_SYBERA_ZUW_BEREICHE (ID,BER_ID,PERS_ID) VALUES (" & NextId & "," & Row("BerId") & "," & m_PersId & ")")
                         End If
                     Next
+                    m_ds.CommitTransaction()
                 End If
             End If
             ' This message and DialogResult also follow when there were no changes.
@@ -118,7 +121,8 @@ Public Class FBereiche
             Me.DialogResult = True
             Me.Close()
         Catch ex As Exception
-
+            m_ds.RollbackTransaction()
+            MsgBox("Fehler beim speichern der Bereiche!" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "Speichern...")
         End Try
     End Sub
 
