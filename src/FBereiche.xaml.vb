@@ -65,6 +65,16 @@ Public Class FBereiche
             Data.Columns.Add("SRC", GetType(Boolean))
             ' On an empty result the previous table and binding are kept.
             If (Data IsNot Nothing AndAlso Data.Rows.Count > 0) Then
+                ' Ticks not saved yet are carried over to the reloaded row of the same area.
+                If m_BerTable IsNot Nothing Then
+                    For Each Row As DataRow In m_BerTable.Select("", "", DataViewRowState.ModifiedCurrent)
+                        If Row("Checked", DataRowVersion.Original) <> Row("Checked") Then
+                            For Each Reloaded As DataRow In Data.Select("BerId=" & Row("BerId"))
+                                Reloaded("Checked") = Row("Checked")
+                            Next
+                        End If
+                    Next
+                End If
                 m_BerTable = Data
                 Dim Se As New System.Windows.Data.Binding()
                 Se.Source = Data
