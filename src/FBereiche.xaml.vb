@@ -81,7 +81,7 @@ Public Class FBereiche
                 Me.lstBereiche.SetBinding(Controls.ItemsControl.ItemsSourceProperty, Se)
             End If
         Catch ex As Exception
-
+            MsgBox("Fehler beim laden der Bereiche!" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "Bereiche verwalten...")
         End Try
 
     End Sub
