@@ -89,9 +89,9 @@ Public Class FBereiche
     Private Sub txtSearch_TextChanged(sender As System.Object, e As System.Windows.Controls.TextChangedEventArgs)
         Try
             If (m_BerTable IsNot Nothing) Then
-                ' Single quotes are doubled for DataView filter syntax, and the match is a
-                ' substring match.
-                Dim DV As New DataView(m_BerTable, "BerName Like '*" & txtSearch.Text.Replace("'", "''") & "*'", "", DataViewRowState.CurrentRows)
+                ' Single quotes are doubled, and brackets and wildcards are put in brackets, for
+                ' DataView filter syntax, and the match is a substring match.
+                Dim DV As New DataView(m_BerTable, "BerName Like '*" & System.Text.RegularExpressions.Regex.Replace(txtSearch.Text.Replace("'", "''"), "[\[\]*%]", "[$0]") & "*'", "", DataViewRowState.CurrentRows)
                 Dim Se As New System.Windows.Data.Binding()
                 Se.Source = DV
                 Me.lstBereiche.SetBinding(Controls.ItemsControl.ItemsSourceProperty, Se)
