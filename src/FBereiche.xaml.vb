@@ -273,13 +273,14 @@ Public Class FBereiche
                     Dim drv As DataRowView = itm
                     Dim DelLvi As Controls.ListViewItem = lstBereiche.ItemContainerGenerator.ContainerFromItem(itm)
                     ' Rows marked as target are skipped. Other rows toggle their source mark and
-                    ' colour.
+                    ' colour; a row scrolled out of view has no container and takes its colour
+                    ' from BereichBackgroundConvertor when it is shown.
                     If (IsDBNull(drv("DEST")) OrElse drv("DEST") = False) Then
                         If (IsDBNull(drv("SRC")) OrElse drv("SRC") = False) Then
-                            DelLvi.Background = Media.Brushes.LightGreen
+                            If DelLvi IsNot Nothing Then DelLvi.Background = Media.Brushes.LightGreen
                             drv("SRC") = True
                         Else
-                            DelLvi.Background = Media.Brushes.White
+                            If DelLvi IsNot Nothing Then DelLvi.Background = Media.Brushes.White
                             drv("SRC") = False
                         End If
                     End If
@@ -299,10 +300,10 @@ Public Class FBereiche
             End If
             Dim SetLvi As Controls.ListViewItem = lstBereiche.ItemContainerGenerator.ContainerFromItem(m_DestRow)
             If (Not IsDBNull(m_DestRow("DEST")) AndAlso m_DestRow("DEST") = True) Then
-                SetLvi.Background = Media.Brushes.White
+                If SetLvi IsNot Nothing Then SetLvi.Background = Media.Brushes.White
                 m_DestRow("DEST") = False
             Else
-                SetLvi.Background = Media.Brushes.LightCoral
+                If SetLvi IsNot Nothing Then SetLvi.Background = Media.Brushes.LightCoral
                 m_DestRow("DEST") = True
             End If
         Else
