@@ -251,9 +251,11 @@ Public Class FBereiche
                     ' none point to a removed ID. A person assigned to both a source and the
                     ' target ends up with two rows for the target, which Bereinigen removes.
                     Dim sql As String = "UPDATE T_SYBERA_ZUW_BEREICHE SET BER_ID=" & DestBer & " WHERE BER_ID IN (" & SrcBer.TrimEnd(",") & ")"
+                    m_ds.BeginTransaction()
                     m_ds.ExcecuteNonQuery(sql)
                     sql = "DELETE FROM T_SYBERA_BEREICHE WHERE ID IN (" & SrcBer.TrimEnd(",") & ")"
                     m_ds.ExcecuteNonQuery(sql)
+                    m_ds.CommitTransaction()
                     FillBerliste()
                     txtSearch_TextChanged(Me, Nothing)
                     m_RequestUpdate = True
@@ -262,7 +264,8 @@ Public Class FBereiche
                 End If
             End If
         Catch ex As Exception
-
+            m_ds.RollbackTransaction()
+            MsgBox("Fehler beim zusammenführen der Bereiche!" & vbNewLine & ex.Message, MsgBoxStyle.Critical, "Bereiche zusammenführen...")
         End Try
     End Sub
 
