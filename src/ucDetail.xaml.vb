@@ -487,7 +487,8 @@ Public Class ucDetail
     End Sub
 
     Private Sub cmdSavePers_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        SavePersChanges()
+        ' Without a person chosen through imgChangePers there is nothing to save.
+        If m_SelectedPNR <> String.Empty Then SavePersChanges()
     End Sub
 
     Private Sub SavePersChanges()
