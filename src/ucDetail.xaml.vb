@@ -511,7 +511,7 @@ Public Class ucDetail
             'aktuellen Datensatz einlesen
             UpdateElement()
         Catch ex As Exception
-
+            ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Speichern der Daten " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
