@@ -193,7 +193,7 @@ Public Class ucDetail
                 m_Row.Row.Table.AcceptChanges()
             End If
         Catch ex As Exception
-
+            ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Laden der Person " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
     Private Sub LoadContactData()
@@ -512,6 +512,8 @@ Public Class ucDetail
             UpdateElement()
         Catch ex As Exception
             ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Speichern der Daten " & vbNewLine & ex.Message, ex)
+            ' The row shows the stored person again, not the change that was not saved.
+            UpdateElement()
         End Try
     End Sub
 
