@@ -210,7 +210,8 @@ Public Class ucDetail
                 grdContact.DataContext = Nothing
             End If
         Catch ex As Exception
-
+            grdContact.DataContext = Nothing
+            ISH.LogHandler.ShowError(GetType(ucDetail), "Fehler beim Laden der Kontaktdaten " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
