@@ -148,18 +148,18 @@ Public Class ucDetail
                     Dim pnrdv As String = row("IPA_PNR") & row("IPA_DVERNR")
 
                     If pnrdv = pnrdvOld AndAlso Not row.Equals(dt.Rows(dt.Rows.Count - 1)) Then
-                        If Not bereich.Contains(row("bereich") & ",") Then
+                        If Not (", " & bereich).Contains(", " & row("bereich") & ",") Then
                             bereich &= row("bereich") & ", "
                         End If
-                        If row("zudst").ToString.Length > 0 AndAlso Not zudst.Contains(row("ZUDST") & ",") Then
+                        If row("zudst").ToString.Length > 0 AndAlso Not (", " & zudst).Contains(", " & row("ZUDST") & ",") Then
                             zudst &= row("ZUDST") & ", "
                         End If
                     Else
                         If row.Equals(dt.Rows(dt.Rows.Count - 1)) Then
-                            If Not bereich.Contains(row("bereich") & ",") Then
+                            If Not (", " & bereich).Contains(", " & row("bereich") & ",") Then
                                 bereich &= row("bereich") & ", "
                             End If
-                            If row("zudst").ToString.Length > 0 AndAlso Not zudst.Contains(row("ZUDST") & ",") Then
+                            If row("zudst").ToString.Length > 0 AndAlso Not (", " & zudst).Contains(", " & row("ZUDST") & ",") Then
                                 zudst &= row("ZUDST") & ", "
                             End If
                         End If
