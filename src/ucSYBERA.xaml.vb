@@ -139,12 +139,13 @@ Public Class ucSYBERA
                 Next
                 ' erlaubt suche über alle felder
                 Dim filter As String = ""
-                ' String columns use a LIKE match with wildcards on both sides. Numeric columns
-                ' are compared only when the text is numeric.
+                ' String columns use a LIKE match with wildcards on both sides; quotes are doubled
+                ' and brackets and wildcards in the text put in brackets. Numeric columns are
+                ' compared only when the text is numeric.
                 If Not FilterText = String.Empty Then
                     For Each col As DataColumn In newDT.Columns
                         If col.DataType Is GetType(String) Then
-                            filter &= col.ColumnName & " Like '*" & FilterText & "*' OR "
+                            filter &= col.ColumnName & " Like '*" & System.Text.RegularExpressions.Regex.Replace(FilterText.Replace("'", "''"), "[\[\]*%]", "[$0]") & "*' OR "
                         ElseIf IsNumeric(FilterText) Then
                             filter &= col.ColumnName & " = " & FilterText & " OR "
                         End If
