@@ -372,7 +372,7 @@ Public Class ucSYBERA
 				BereichID = CStr(row("ID"))
 				SQL = "select pers.IPA_PNR, ps.IDENT  from T_SYBERA_ZUW_BEREICHE ber" & vbCrLf &
 				      "                left join T_SYBERA_PERSONEN PERS on PERS.id = ber.PERS_ID" & vbCrLf &
-				      vbTab & vbTab & vbTab & vbTab & "left join T_FMS_Person ps on ps.PNR = PERS.IPA_PNR" & vbCrLf &
+				      vbTab & vbTab & vbTab & vbTab & "left join T_FMS_Person ps on ps.PNR = PERS.IPA_PNR and ps.DVERNR = PERS.IPA_DVERNR" & vbCrLf &
 				      "                where BER_ID = " & BereichID
 			Next
 			Dim pnrstring As String = ""
@@ -420,7 +420,7 @@ Public Class ucSYBERA
                 SQL = "select ID,pers.PNR,dvernr,orgbez from T_FMS_Person pers" & vbCrLf
                 ' The left join returns persons not yet in T_SYBERA_PERSONEN with an empty ID, so
                 ' they are created below.
-                SQL = SQL & "Left join T_SYBERA_PERSONEN sybera on sybera.IPA_PNR = pers.PNR" & vbCrLf
+                SQL = SQL & "Left join T_SYBERA_PERSONEN sybera on sybera.IPA_PNR = pers.PNR and sybera.IPA_DVERNR = pers.DVERNR" & vbCrLf
                 SQL = SQL & ("where pers.pnr in (" & pnrstringlist & ")")
 
                 Dim dtpers As DataTable = m_ds.RunQuery(SQL)
