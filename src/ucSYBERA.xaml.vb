@@ -202,7 +202,7 @@ Public Class ucSYBERA
 	Private Sub OnTimer(sender As Object, e As EventArgs)
 		' Each keystroke only stamps a time, and the list reloads once typing has paused.
 		If m_LastKeyTime.HasValue Then
-			If (Now - m_LastKeyTime.Value).Milliseconds >= 200 Then
+			If (Now - m_LastKeyTime.Value).TotalMilliseconds >= 200 Then
 				' The stamp is reset first so that one pause reloads the list only once.
 				m_LastKeyTime = Nothing
 				FillList(txtSearch.Text)
