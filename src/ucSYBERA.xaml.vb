@@ -171,7 +171,7 @@ Public Class ucSYBERA
 
 			End If
 		Catch ex As Exception
-
+			LogHandler.ShowError(GetType(ucSYBERA), "Fehler beim Laden der Personen " & vbNewLine & ex.Message, ex)
 		End Try
 
 	End Sub
