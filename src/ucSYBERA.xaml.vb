@@ -245,7 +245,7 @@ Public Class ucSYBERA
                 MsgBox("Person wurde erfolgreich aktualisiert!", MsgBoxStyle.Information, "Personaldaten aktualisieren...")
             End If
         Catch ex As Exception
-            'Nichts zu tun
+            LogHandler.ShowError(GetType(ucSYBERA), "Fehler beim Aktualisieren der Person " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
