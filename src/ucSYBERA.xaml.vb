@@ -256,10 +256,13 @@ Public Class ucSYBERA
 
                 ' The offices must be deleted before their link rows, because the subquery finds
                 ' them through T_SYBERA_ZUW_DIENSTSTELLEN. The person row goes last.
+                ' All four run in one transaction, which the Catch rolls back.
+                m_ds.BeginTransaction()
                 m_ds.RunQuery("DELETE FROM T_SYBERA_DIENSTSTELLEN WHERE ID IN ( SELECT DSTNRK_ID FROM T_SYBERA_ZUW_DIENSTSTELLEN WHERE PERS_ID=" & dv.Item("ID") & ")")
                 m_ds.RunQuery("DELETE FROM T_SYBERA_ZUW_DIENSTSTELLEN WHERE PERS_ID=" & dv.Item("ID"))
                 m_ds.RunQuery("DELETE FROM T_SYBERA_ZUW_BEREICHE WHERE PERS_ID=" & dv.Item("ID"))
                 m_ds.RunQuery("DELETE FROM T_SYBERA_PERSONEN WHERE ID=" & dv.Item("ID"))
+                m_ds.CommitTransaction()
 
                 ' The row is removed from the bound view without a reload, so the filter and
                 ' scroll position stay.
@@ -267,7 +270,8 @@ Public Class ucSYBERA
                 MsgBox("Person wurde erfolgreich gelöscht!", MsgBoxStyle.Information, "Person löschen...")
             End If
         Catch ex As Exception
-            'Nichts zu tun
+            m_ds.RollbackTransaction()
+            LogHandler.ShowError(GetType(ucSYBERA), "Fehler beim Löschen der Person " & vbNewLine & ex.Message, ex)
         End Try
     End Sub
 
