@@ -85,7 +85,7 @@ Public Class SYBERAMain
 #Region "Initialisieren"
 
     ''' <summary>
-    ''' Any error during loading is swallowed, so the host can stay empty with no message.
+    ''' An error during loading is shown, and the host then stays empty.
     ''' </summary>
     Private Sub Main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -120,7 +120,8 @@ Public Class SYBERAMain
 
             host.Cursor = Cursors.Arrow
 
-        Catch
+        Catch ex As Exception
+            ShowError(GetType(SYBERAMain), "Fehler beim Laden des Plug-Ins " & vbNewLine & ex.Message, ex)
         End Try
 
     End Sub
