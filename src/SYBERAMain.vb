@@ -173,6 +173,7 @@ Public Class SYBERAMain
         Catch ex As Exception
             ' Falls irgendwie doch noch eine Fehler auftreten sollte, sorgt dieser
             ' für das Abfangen und eliminiert weitere Fehlerauswirkungen
+            ShowError(GetType(SYBERAMain), "Fehler beim Öffnen der Berichte " & vbNewLine & ex.Message, ex)
         End Try
 
     End Sub
