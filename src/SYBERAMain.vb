@@ -282,11 +282,12 @@ Public Class SYBERAMain
         ' gives 640 each, and 1000 with 3 gives 333.
         w = s.WorkingArea.Width / m_ReportWindows.Count
 
-        ' Windows are placed side by side from x = 0, each as tall as the working area.
+        ' Windows are placed side by side from the working area's top left corner, each as tall
+        ' as the working area.
         For Each f As Form In m_ReportWindows.Values
             ' A window must be normal before its location and size take effect.
             f.WindowState = FormWindowState.Normal
-            f.Location = New Point(w * rc, 0)
+            f.Location = New Point(s.WorkingArea.Left + w * rc, s.WorkingArea.Top)
             f.Size = New Size(w, s.WorkingArea.Height)
             rc += 1
         Next
