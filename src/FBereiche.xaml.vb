@@ -269,21 +269,21 @@ Public Class FBereiche
         End Try
     End Sub
 
-    Private Sub cmsSetSrc_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
+    Private Sub cmdSetSrc_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         If (lstBereiche.SelectedItems.Count > 0) Then
             For Each itm In lstBereiche.SelectedItems
                 If (TypeOf itm Is DataRowView) Then
                     Dim drv As DataRowView = itm
-                    Dim DelLvi As Controls.ListViewItem = lstBereiche.ItemContainerGenerator.ContainerFromItem(itm)
+                    Dim SrcLvi As Controls.ListViewItem = lstBereiche.ItemContainerGenerator.ContainerFromItem(itm)
                     ' Rows marked as target are skipped. Other rows toggle their source mark and
                     ' colour; a row scrolled out of view has no container and takes its colour
                     ' from BereichBackgroundConvertor when it is shown.
                     If (IsDBNull(drv("DEST")) OrElse drv("DEST") = False) Then
                         If (IsDBNull(drv("SRC")) OrElse drv("SRC") = False) Then
-                            If DelLvi IsNot Nothing Then DelLvi.Background = Media.Brushes.LightGreen
+                            If SrcLvi IsNot Nothing Then SrcLvi.Background = Media.Brushes.LightGreen
                             drv("SRC") = True
                         Else
-                            If DelLvi IsNot Nothing Then DelLvi.Background = Media.Brushes.White
+                            If SrcLvi IsNot Nothing Then SrcLvi.Background = Media.Brushes.White
                             drv("SRC") = False
                         End If
                     End If
