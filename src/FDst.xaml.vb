@@ -14,8 +14,6 @@ Public Class FDst
 
     Private m_PersId As Integer
 
-    Private m_BerTable As DataTable
-
     Private m_ReadOnly As Boolean = True
 
     Sub New(ByVal ds As ISHDataSource, ByVal PersId As Integer, ByVal [ReadOnly] As Boolean)
@@ -34,7 +32,7 @@ Public Class FDst
     ''' The unit choices are filled before the person's assignments so both lists are ready when
     ''' the window first shows.
     ''' </summary>
-    Private Sub FBereiche_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub FDst_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         FillOrgBez()
         FillDST()
     End Sub
@@ -61,8 +59,8 @@ Public Class FDst
             sql &= "inner join t_sybera_dienststellen as dst on @persid = dstzw.pers_id and dstzw.dstnrk_id=dst.id"
 
             Dim dt As DataTable = m_ds.RunQuery(sql, {m_ds.GetNewParameter("persid", m_PersId)})
-            lstBereiche.DisplayMemberPath = "ORGBEZ"
-            lstBereiche.ItemsSource = dt.DefaultView
+            lstDst.DisplayMemberPath = "ORGBEZ"
+            lstDst.ItemsSource = dt.DefaultView
         Catch ex As Exception
             ShowError(GetType(FDst), "Fehler beim Laden der Dienststelle " & vbCrLf & ex.Message, ex)
         End Try
@@ -112,7 +110,7 @@ Public Class FDst
 
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Try
-            Dim dv As DataRowView = lstBereiche.SelectedItem
+            Dim dv As DataRowView = lstDst.SelectedItem
             ' The person's link is removed before the unit row it points to.
             m_ds.RunQuery("DELETE FROM T_SYBERA_ZUW_DIENSTSTELLEN WHERE DSTNRK_ID=@dstid AND PERS_ID=@persid", {m_ds.GetNewParameter("dstid", dv("ID")), m_ds.GetNewParameter("persid", m_PersId)})
             m_ds.RunQuery("DELETE FROM T_SYBERA_DIENSTSTELLEN WHERE ID=@dstid", {m_ds.GetNewParameter("dstid", dv("ID"))})
