@@ -52,7 +52,7 @@ Public Class ucDetail
         m_bg.WorkerSupportsCancellation = True
         AddHandler m_bg.DoWork, AddressOf Me.DocumentOpenAsync
         AddHandler m_bg.ProgressChanged, AddressOf Me.DocumentReportProgress
-        AddHandler m_bg.RunWorkerCompleted, AddressOf Me.DocumentOpenCompted
+        AddHandler m_bg.RunWorkerCompleted, AddressOf Me.DocumentOpenCompleted
 
         m_Timer.Interval = 400
         m_Timer.Enabled = False
@@ -283,7 +283,7 @@ Public Class ucDetail
 
     Private Sub OpenDocument()
         Try
-            Dim SQL As String = "select * from t_doc_ext where categoryid=" & 2070 & " and wid=" & 1 & " and rkv_id=@rkv_id"
+            Dim SQL As String = "select * from t_doc_ext where categoryid=" & SYBERAMain.DOC_CAT & " and wid=" & SYBERAMain.Doc_WID & " and rkv_id=@rkv_id"
 
             Dim dtDoc As DataTable = m_ds.RunQuery(SQL, New Common.DbParameter() {m_ds.GetNewParameter("rkv_id", m_Row("ipa_pnr"))})
             Dim row As DataRow = Nothing
@@ -365,7 +365,7 @@ Public Class ucDetail
         End Try
     End Sub
 
-    Private Sub DocumentOpenCompted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
+    Private Sub DocumentOpenCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
         Try
             prgDoc.Visibility = Windows.Visibility.Hidden
             If e.Cancelled = False Then
@@ -529,15 +529,15 @@ Public Class ucDetail
     End Sub
 
     Private Sub cmdZuDST_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim chillDst As New FDst(m_ds, m_Row("ID"), m_ReadOnly)
-        If chillDst.ShowDialog Then
+        Dim dlg As New FDst(m_ds, m_Row("ID"), m_ReadOnly)
+        If dlg.ShowDialog Then
             UpdateElement()
         End If
     End Sub
 
     Private Sub chkImgSize_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles chkImgSize.Click
         Try
-            imgUnterschrift.Stretch = CInt(IIf(chkImgSize.IsChecked.Value, Windows.Media.Stretch.None, Windows.Media.Stretch.Uniform))
+            imgUnterschrift.Stretch = If(chkImgSize.IsChecked.Value, Windows.Media.Stretch.None, Windows.Media.Stretch.Uniform)
         Catch ex As Exception
 
         End Try
@@ -545,7 +545,7 @@ Public Class ucDetail
 
     Private Sub cmdLoadNewUnter_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdLoadNewUnter.Click
         Try
-            Dim d As New FDoc(m_ds, m_PlugInManager, 2070, 1, m_Row("IPA_PNR"), True)
+            Dim d As New FDoc(m_ds, m_PlugInManager, SYBERAMain.DOC_CAT, SYBERAMain.Doc_WID, m_Row("IPA_PNR"), True)
             d.DocServerPath = ISH.PropertyService.Get(Of String)("RKVView.Documents.DocServerPath", "L:\RKVView_Dokumente")
             d.DocServerVerifyPath = ISH.PropertyService.Get(Of String)("RKVView.Documents.DocServerVerifyPath", "L:\RKVView_Dokumente\Verify")
             d.DocServerTimeOut = ISH.PropertyService.Get(Of Integer)("RKVView.Documents.Timeout", 120)
