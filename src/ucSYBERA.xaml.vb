@@ -1,4 +1,4 @@
-Imports ish.BLL
+Imports ISH.BLL
 Imports ISH
 Imports ISH.XMLStructure
 Imports System.Data.Common
@@ -68,7 +68,7 @@ Public Class ucSYBERA
 	End Sub
 
 	Private Sub ApplyRights()
-		m_SecPol = LROOESecurityProvider.GetInheritedSecPolicy("SYBERAManagement")
+		m_SecPol = LROOESecurityProvider.GetInheritedSecPolicy(SYBERAMain.ProvidedName)
 		If m_SecPol.AllowRead Then
 			If Not m_SecPol.AllowWrite Then
 				' Without write rights the refresh, delete and copy menu is removed completely.
@@ -119,8 +119,6 @@ Public Class ucSYBERA
                 Dim newDT As DataTable = dt.Clone()
                 ' Es wird alles nach Pers Nummer und Dvernr gruppiert und dann in die Liste der Bereiche geaggregated
                 ' die query ermittelt alle Records zu einer Person mehrfach -> ist im moment performanter als sub select bleibt so
-                Dim firstpnrdv As String = CStr(dt.Rows(0)("IPA_PNR") & dt.Rows(0)("IPA_DVERNR"))
-                Dim firstrow As Object() = dt.Rows(0).ItemArray
                 ' Rows are grouped per person (PNR + DVERNR), and the area names and responsible
                 ' offices are joined into one comma list each. Substring(1) drops the leading
                 ' comma, so areas A and B give ",A,B" → "A,B".
@@ -252,7 +250,7 @@ Public Class ucSYBERA
 
     Private Sub mnuDelete_Click(sender As Object, e As RoutedEventArgs)
         Try
-            If MsgBox("Wollen Sie diese Person wirklich löschen?", CType(MsgBoxStyle.Question + MsgBoxStyle.YesNo, MsgBoxStyle), "Person löschen...") = MsgBoxResult.Yes Then
+            If MsgBox("Wollen Sie diese Person wirklich löschen?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Person löschen...") = MsgBoxResult.Yes Then
                 Dim dv As DataRowView = CType(lstPersons.SelectedItem, DataRowView)
 
                 ' The offices must be deleted before their link rows, because the subquery finds
@@ -430,7 +428,7 @@ Public Class ucSYBERA
 
                 Dim dtpers As DataTable = m_ds.RunQuery(SQL)
                 For Each row As System.Data.DataRow In dtpers.Rows
-                    If (IsDBNull(row.Item("ID")) OrElse row.Item("ID").ToString() = [String].Empty) Then
+                    If (IsDBNull(row.Item("ID")) OrElse row.Item("ID").ToString() = String.Empty) Then
                         Dim personid As String = CStr(Utils.GetLastId("ID", "T_SYBERA_PERSONEN", m_ds))
                         SQL = "INSERT INTO T_SYBERA_PERSONEN (ID,IPA_PNR,IPA_DVERNR,IPA_ORGBEZ) VALUES (@id,@pnr,@dvernr,@orgbez)"
                         Dim params(3) As DbParameter
