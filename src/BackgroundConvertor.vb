@@ -171,7 +171,6 @@ Public Class ToolTipConverter
                     End If
                 End If
                 If sToolTip <> String.Empty Then
-                    Dim T As New TextBlock With {.Text = sToolTip}
                     Return New ToolTip With {.Content = sToolTip}
 
                 End If
