@@ -106,17 +106,17 @@ Public Class SYBERAMain
 
             m_PlugInManager = Me.PlugInManager
 
-            Dim ucDetail = New ucDetail(m_PlugInManager)
-            Dim syberaView = New ucSYBERA(m_datasource, ucDetail)
+            Dim detailView = New ucDetail(m_PlugInManager)
+            Dim syberaView = New ucSYBERA(m_datasource, detailView)
             ' NaN size lets the WPF view stretch to fill the host instead of keeping a fixed size.
             syberaView.Height = Double.NaN
             syberaView.Width = Double.NaN
             host.Child = syberaView
             ' The detail view is shared: the request view gets it in its constructor and also
             ' shows it in its expander.
-            syberaView.expDetails.Content = ucDetail
+            syberaView.expDetails.Content = detailView
             syberaView.expDetails.IsExpanded = True
-            ucDetail.Width = Double.NaN
+            detailView.Width = Double.NaN
 
             host.Cursor = Cursors.Arrow
 
