@@ -91,7 +91,7 @@ Public Class FBereiche
             If (m_BerTable IsNot Nothing) Then
                 ' Single quotes are doubled, and brackets and wildcards are put in brackets, for
                 ' DataView filter syntax, and the match is a substring match.
-                Dim DV As New DataView(m_BerTable, "BerName Like '*" & System.Text.RegularExpressions.Regex.Replace(txtSearch.Text.Replace("'", "''"), "[\[\]*%]", "[$0]") & "*'", "", DataViewRowState.CurrentRows)
+                Dim DV As New DataView(m_BerTable, "BerName Like '*" & EscapeLike(txtSearch.Text) & "*'", "", DataViewRowState.CurrentRows)
                 Dim Se As New System.Windows.Data.Binding()
                 Se.Source = DV
                 Me.lstBereiche.SetBinding(Controls.ItemsControl.ItemsSourceProperty, Se)

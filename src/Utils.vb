@@ -11,4 +11,12 @@ Public Class Utils
         End If
 
     End Function
+
+    ''' <summary>
+    ''' Text for a DataView LIKE filter: single quotes are doubled, and brackets and wildcards are
+    ''' put in brackets, so they match themselves.
+    ''' </summary>
+    Shared Function EscapeLike(ByVal Text As String) As String
+        Return System.Text.RegularExpressions.Regex.Replace(Text.Replace("'", "''"), "[\[\]*%]", "[$0]")
+    End Function
 End Class

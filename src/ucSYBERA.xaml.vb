@@ -141,7 +141,7 @@ Public Class ucSYBERA
                 ' and brackets and wildcards in the text put in brackets. Numeric columns are
                 ' compared only when the text is numeric.
                 If Not FilterText = String.Empty Then
-                    Dim LikeText As String = System.Text.RegularExpressions.Regex.Replace(FilterText.Replace("'", "''"), "[\[\]*%]", "[$0]")
+                    Dim LikeText As String = Utils.EscapeLike(FilterText)
                     For Each col As DataColumn In newDT.Columns
                         If col.DataType Is GetType(String) Then
                             filter &= col.ColumnName & " Like '*" & LikeText & "*' OR "
